@@ -25,7 +25,7 @@ Partial Public Class Calculator
     Public Function ExecuteCalculate(ByVal SerieValues As SerieData, _
                         ByVal SrcRunResults As RunResultsData, _
                         ByVal ProcessedRunResults As RunResultsData, _
-                        ByVal FilteredRunResults As RunResultsData) As EndResultsData Implements ICalculator.ExecuteCalculate
+                        ByVal FilteredRunResults As RunResultsData) As EndResultsData
 
         Dim RightAns As Boolean
 
