@@ -777,7 +777,7 @@ Partial Public Class Calculator
             Return CheckCalibratorsRegression(KorB, lineReg, serieValues, resultsData)
         End If
 
-        Return kFailure
+        Return False
 
 
     End Function
