@@ -274,13 +274,13 @@ Partial Public Class Calculator
             If IsError Then
                 Say("Msg:ContaminationMessageEng " & badChannels.ToString())
                 SetResultErrorAndMessage(endResult, True, _
-                                        String.Format("{0} ({1})", serieValues.ContaminationMessageEng, badChannels.ToString()), _
-                                        String.Format("{0} ({1})", serieValues.ContaminationMessageRus, badChannels2.ToString()))
+                                        String.Format("{0} {1})", serieValues.ContaminationMessageEng, badChannels.ToString()), _
+                                        String.Format("{0} {1})", serieValues.ContaminationMessageRus, badChannels2.ToString()))
             ElseIf IsIsOKVko Then
                 Say("Msg:ControlOKMessageEng " & badChannels.ToString())
                 SetResultErrorAndMessage(endResult, False, _
-                                        String.Format("{0} ({1})", serieValues.ControlOKMessageEng, badChannels.ToString()), _
-                                        String.Format("{0} ({1})", serieValues.ControlOKMessageRus, badChannels2.ToString()))
+                                        String.Format("{0} {1})", serieValues.ControlOKMessageEng, badChannels.ToString()), _
+                                        String.Format("{0} {1})", serieValues.ControlOKMessageRus, badChannels2.ToString()))
             Else
                 Say("Msg:OK")
                 SetResultErrorAndMessage(endResult, False, serieValues.ControlOKMessageEng, serieValues.ControlOKMessageRus)
@@ -380,8 +380,8 @@ Partial Public Class Calculator
             If IsError Then
                 Say("Msg:ControlOKMessageEng " & badChannels.ToString())
                 SetResultErrorAndMessage(endResult, True, _
-                                        String.Format("{0} ({1})", serieValues.ContaminationMessageEng, badChannels.ToString()), _
-                                        String.Format("{0} ({1})", serieValues.ContaminationMessageRus, badChannels2.ToString()))
+                                        String.Format("{0} {1})", serieValues.ContaminationMessageEng, badChannels.ToString()), _
+                                        String.Format("{0} {1})", serieValues.ContaminationMessageRus, badChannels2.ToString()))
             ElseIf IsIsOKVko Then
                 ' A Vko-only finding in B- uses the fixed B- comment without the channel list,
                 ' unlike K-.
