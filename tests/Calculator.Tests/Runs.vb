@@ -41,21 +41,22 @@ Public Module Runs
     End Function
 
     ''' <summary>
-    ''' A valid run: calibrators on Ct = 40 - 3.3 * log10(C) in both channels, B- and K- clean,
-    ''' PC1 at 63 copies and PC2 at 2000, no samples.
+    ''' A valid run. Each calibrator's three repeats lie 0.1 below, on and 0.1 above the line:
+    ''' B1-B3 in green on Ct = 40 - 3.3 * log10(C), K1-K3 in yellow on Ct = 41 - 3.4 * log10(C).
+    ''' B- and K- are clean, PC1 comes to 63 copies and PC2 to 2000. No samples.
     ''' </summary>
     Public Function ValidRun() As CalculationContext
         Dim context As CalculationContext = NewRun()
-        For Each reagent As String In {"B1", "B2", "B3", "K1", "K2", "K3"}
-            Dim Ct As Double = 40 - 3.3 * (2 + CInt(reagent.Substring(1)))
-            For repeat As Integer = 1 To 3
-                AddMeasure(context, reagent, Ct, Ct)
+        For level As Integer = 1 To 3
+            For Each offset As Double In {-0.1, 0.0, 0.1}
+                AddMeasure(context, "B" & level, 40 - 3.3 * (2 + level) + offset, NoCt)
+                AddMeasure(context, "K" & level, NoCt, 41 - 3.4 * (2 + level) + offset)
             Next
         Next
         AddMeasure(context, "Bminus", 26.8, NoCt)
         AddMeasure(context, "Kminus", NoCt, NoCt)
-        AddMeasure(context, "PC1", 26.8, 28.45)
-        AddMeasure(context, "PC2", 26.8, 23.5)
+        AddMeasure(context, "PC1", 26.8, 29.1)
+        AddMeasure(context, "PC2", 26.8, 24.0)
         Return context
     End Function
 
