@@ -33,7 +33,7 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub CalibratorWithoutCtFailsTheRunAndLeavesSamplesUnjudged()
+    Public Sub CalibratorWithoutCtFailsTheRunAndLeavesSamplesAndControlsUnjudged()
         Dim context As CalculationContext = ValidRun()
         AddMeasure(context, "B3", NoCt, NoCt)
         AddSample(context, "Plasma_1", 26.8, 25.7)
@@ -44,11 +44,14 @@ Public Class RuleTests
         Assert.Equal("CalibratorsFailureMessageEng", result.ErrorMessage1)
         Assert.Equal("CalibratorsFailureMessageRus", result.ErrorMessage2)
         Assert.Equal("CalibratorFailureMessageEng", result.ReagentResults("B3")(3).TestResults("ResCopies").ErrorMessage1)
-        ' Without a valid calibration a sample gets neither a result nor a verdict.
+        ' Without a valid calibration no sample or control gets a verdict, and a sample gets no result.
         Dim sample As DigitalTestResult = result.SamplesResults(0).TestResults("ResCopies")
         Assert.Equal(Double.NaN, sample.Result)
         Assert.False(sample.IsError)
         Assert.Null(sample.ErrorMessage1)
+        For Each control As String In {"Bminus", "Kminus", "PC1", "PC2"}
+            Assert.Null(result.ReagentResults(control)(0).TestResults("ResCopies").ErrorMessage1)
+        Next
     End Sub
 
     ''' <summary>
