@@ -27,7 +27,7 @@ Partial Public Class Calculator
                         ByVal ProcessedRunResults As RunResultsData, _
                         ByVal FilteredRunResults As RunResultsData) As EndResultsData
 
-        Dim RightAns As Boolean
+        Dim HasData As Boolean
 
 
         Dim endResults As New EndResultsData()
@@ -35,32 +35,32 @@ Partial Public Class Calculator
         endResults.RunStatus = E_RunStatus.Success
 
         'Проверяем, есть ли данные,если нет то ошибка
-        RightAns = False
+        HasData = False
 
         Say("Проверяем, запонены ли значения Ct")
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.B1)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.B2)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.B3)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.K1)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.K2)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.K3)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.Bminus)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.PC1)
-        RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.PC2)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.B1)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.B2)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.B3)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.K1)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.K2)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.K3)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.Bminus)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.PC1)
+        HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.PC2)
         ' Kminus is optional. The other reagent arrays are used without a Nothing check here and
         ' below.
         If (FilteredRunResults.Reagents.Kminus IsNot Nothing) Then
-            RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Reagents.Kminus)
+            HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Reagents.Kminus)
         End If
         Dim i As Integer = 0
         ' The sample loop stops at the first sample with a filled Ct, while all reagents are
         ' checked regardless. The run fails only when no reagent and no sample has any Ct.
-        While i < FilteredRunResults.Samples.Length And Not RightAns
-            RightAns = RightAns Or CheckCtForNotNull(FilteredRunResults.Samples(i))
+        While i < FilteredRunResults.Samples.Length And Not HasData
+            HasData = HasData Or CheckCtForNotNull(FilteredRunResults.Samples(i))
             i += 1
         End While
 
-        If Not RightAns Then
+        If Not HasData Then
             Say("--Err: NoDataErrorMessageEng")
             endResults.RunStatus = E_RunStatus.Failure
             endResults.RunComment1 = SerieValues.NoDataErrorMessageEng
@@ -231,7 +231,7 @@ Partial Public Class Calculator
 
         If isRegressionsRight Then
             Dim IsError As Boolean = False
-            Dim IsIsOKVko As Boolean = False
+            Dim IsOKVko As Boolean = False
             Dim badChannels As New Text.StringBuilder("(")
             Dim badChannels2 As New Text.StringBuilder("(")
             Dim AddErr As Boolean
@@ -250,7 +250,7 @@ Partial Public Class Calculator
                                 If cd.Info.IsVko Then
                                     Say("--Err: Vko")
                                     AddErr = True
-                                    IsIsOKVko = True
+                                    IsOKVko = True
                                 ElseIf Not String.IsNullOrEmpty(cd.Info.ChannelBinding1) Then
                                     Say("--Err: Specific")
                                     AddErr = True
@@ -276,7 +276,7 @@ Partial Public Class Calculator
                 SetResultErrorAndMessage(endResult, True, _
                                         String.Format("{0} {1})", serieValues.ContaminationMessageEng, badChannels.ToString()), _
                                         String.Format("{0} {1})", serieValues.ContaminationMessageRus, badChannels2.ToString()))
-            ElseIf IsIsOKVko Then
+            ElseIf IsOKVko Then
                 Say("Msg:ControlOKMessageEng " & badChannels.ToString())
                 SetResultErrorAndMessage(endResult, False, _
                                         String.Format("{0} {1})", serieValues.ControlOKMessageEng, badChannels.ToString()), _
@@ -325,7 +325,7 @@ Partial Public Class Calculator
 
         If isRegressionsRight Then
             Dim IsError As Boolean = False
-            Dim IsIsOKVko As Boolean = False
+            Dim IsOKVko As Boolean = False
 
             Dim badChannels As New Text.StringBuilder("(")
             Dim badChannels2 As New Text.StringBuilder("(")
@@ -348,7 +348,7 @@ Partial Public Class Calculator
                                     Say(C_Green & "<" & serieValues.C_VKOmax)
                                     Say("--Err: Vko")
                                     AddErr = True
-                                    IsIsOKVko = True
+                                    IsOKVko = True
 
                                 End If
                             ElseIf Not String.IsNullOrEmpty(cd.Info.ChannelBinding1) Then 'not Vko in B-
@@ -382,7 +382,7 @@ Partial Public Class Calculator
                 SetResultErrorAndMessage(endResult, True, _
                                         String.Format("{0} {1})", serieValues.ContaminationMessageEng, badChannels.ToString()), _
                                         String.Format("{0} {1})", serieValues.ContaminationMessageRus, badChannels2.ToString()))
-            ElseIf IsIsOKVko Then
+            ElseIf IsOKVko Then
                 ' A Vko-only finding in B- uses the fixed B- comment without the channel list,
                 ' unlike K-.
                 Say("Msg:BminusVKOCommentEng ")
@@ -745,7 +745,7 @@ Partial Public Class Calculator
     ''' Проводит проверку результатов регрессии
     ''' </summary>
     ''' <param name="KorB">Тип реагента, для которого проводится проверка</param>
-    ''' <param name="kFailure">Есть ли неудачный калибратор</param>
+    ''' <param name="failure">Есть ли неудачный калибратор</param>
     ''' <param name="lineReg">Линейная регрессия</param>
     ''' <param name="serieValues">Параметры расчета серии</param>
     ''' <param name="resultsData">Результаты расчета серии</param>
@@ -754,7 +754,7 @@ Partial Public Class Calculator
     ''' <returns>Верны ли параметры</returns>
     ''' <remarks></remarks>
     Public Function GetRegressionParams(ByVal KorB As String, _
-                                        ByVal kFailure As Boolean, _
+                                        ByVal failure As Boolean, _
                                         ByVal lineReg As NumericalMethods.Approximation.LinearRegression, _
                                         ByVal serieValues As SerieData, _
                                         ByRef resultsData As EndResultsData, _
@@ -773,7 +773,7 @@ Partial Public Class Calculator
         channelAddResults.Efficiency = Math.Round((10 ^ (-1 / lineReg.Slope) - 1), 3)
 
 
-        If kFailure = False Then
+        If failure = False Then
             Return CheckCalibratorsRegression(KorB, lineReg, serieValues, resultsData)
         End If
 
@@ -863,18 +863,18 @@ Partial Public Class Calculator
     ''' <summary>
     ''' Добавляет калибраторы в регрессию
     ''' </summary>
-    ''' <param name="Chres">Тип реагента: К или В</param>
+    ''' <param name="KorB">Тип реагента: К или В</param>
     ''' <param name="calibratorRepeatsMeasureData">Измерения калибраторов</param>
-    ''' <param name="C_t">Концентрация</param>
+    ''' <param name="concentration">Концентрация</param>
     ''' <param name="calibratorRepeatsResultData">Результаты расчета калибраторов</param>
     ''' <param name="LR">Регрессия</param>
     ''' <param name="resultsData">Результаты расчета серии</param>
     ''' <param name="failure">Ошибка</param>
     ''' <param name="serieValues">Параметры расчета серии</param>
     ''' <remarks></remarks>
-    Public Sub AddCalibrator(ByVal Chres As String, _
+    Public Sub AddCalibrator(ByVal KorB As String, _
                              ByVal calibratorRepeatsMeasureData() As MeasureData, _
-                            ByVal C_t As Double, _
+                            ByVal concentration As Double, _
                             ByRef calibratorRepeatsResultData() As EndResultData, _
                             ByRef LR As NumericalMethods.Approximation.LinearRegression, _
                             ByRef resultsData As EndResultsData, _
@@ -889,11 +889,11 @@ Partial Public Class Calculator
                 calibratorRepeatsResultData(i) = CreateReagentEndResult(calibratorRepeatsMeasureData(i), False, "", "")
 
                 ' Any group name other than "B" uses the yellow channel.
-                If (Chres = "B") Then
-                    AddCalibrationPoint(C_t, calibratorRepeatsMeasureData(i).Mix1.Green.Ct, LR, _
+                If (KorB = "B") Then
+                    AddCalibrationPoint(concentration, calibratorRepeatsMeasureData(i).Mix1.Green.Ct, LR, _
                         resultsData.Graphs.GreenCalibration.CalibrationPoints, failure)
                 Else
-                    AddCalibrationPoint(C_t, calibratorRepeatsMeasureData(i).Mix1.Yellow.Ct, LR, _
+                    AddCalibrationPoint(concentration, calibratorRepeatsMeasureData(i).Mix1.Yellow.Ct, LR, _
                             resultsData.Graphs.YellowCalibration.CalibrationPoints, failure)
                 End If
 
