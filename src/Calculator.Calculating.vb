@@ -1,7 +1,6 @@
 Imports CalculationLib
 
 Partial Public Class Calculator
-    Implements CalculationLib.ICalculator
 
 #Region "Debug functions"
     ''' <summary>

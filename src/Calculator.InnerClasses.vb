@@ -4,7 +4,6 @@ Imports CalculationLib.GraphComponents
 Imports System.Collections.Generic
 
 Partial Public Class Calculator
-	Implements ICalculator
 
 #Region "Inner Classes"
 
